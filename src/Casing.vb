@@ -348,7 +348,8 @@ Public Class Casing
     End Sub
     ''' <summary>
     ''' Searches downward from SmallestSide in steps of 10 and stops once the diameter drops
-    ''' below 400. Only H and W are compared. The depth L is not checked.
+    ''' below 400. Only H and W are compared, and an H of 0 (no casing fits) is passed over. The
+    ''' depth L is not checked.
     ''' </summary>
     Friend Function largestPossibleRotor(ByVal SmallestSide As Integer, ByVal CasingType As String, ByVal Depth As Rotor.RotorDepth, ByRef Diameter As Integer) As Boolean
         Diameter = SmallestSide
@@ -357,7 +358,7 @@ Public Class Casing
             smallestPossibleCasing(Diameter, CasingType, Depth, a, b, c)
             ' For CS with SmallestSide 1000: 990 needs 1090, and so on down to 900, which
             ' needs 1000 and is accepted.
-            If a <= SmallestSide And b <= SmallestSide Then Return True
+            If a > 0 And a <= SmallestSide And b <= SmallestSide Then Return True
             Diameter += -10
         Loop
         ' On failure, Diameter holds the last value reached, which is below 400.

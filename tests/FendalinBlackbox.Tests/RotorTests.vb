@@ -157,6 +157,11 @@ Public Class RotorTests
         Assert.Equal("OT-N-W-1500;*OT-N-W-1450;OT-N-W-1400;OT-N-W-1350;OT-L-W-1350;OT-L-W-1300;OT-L-W-1250;OT-L-W-1200;", answer)
         Assert.False(r.SuggestRotor("XX", 12, "CS", 1700, 0.75, 150, answer))
         Assert.StartsWith("-2147221492: This rotortype is not defined", answer)
+        ' No CSD casing holds more than 2400 mm. With no size within 1 Pa the largest tried is named.
+        Assert.True(r.SuggestRotor("OT", 12, "CSD", 3000, 0.75, 1, answer))
+        Assert.Equal("OT-N-W-2400", answer)
+        Assert.False(r.SuggestRotor("OT", 12, "XYZ", 1700, 0.75, 150, answer))
+        Assert.Equal("Could not get largest possible rotor size", answer)
     End Sub
 
     <Fact>
