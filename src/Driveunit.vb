@@ -239,7 +239,7 @@ Public Class Driveunit
                             .CU = "MicroMax 370"
                             .PriceName = "AP71tMM"
                             .Vikt = 9.3
-                            .ConnVoltContr = " V / 50/60 Hz"
+                            .ConnVoltContr = "1x230 V / 50/60 Hz"
                             .MotorVolt = "3x230 V"
                             .MotorCurrent = "1.92A"
                         Case Else

@@ -22,6 +22,7 @@ Public Class DriveunitTests
     Public Sub ControlledDrives_AndNone()
         Dim d As New Driveunit With {.Drivetype = Driveunit.Drives.driveMicroMax, .Diameter = 3000}
         Assert.Equal("MicroMax 370", d.ControlUnit)
+        Assert.Equal("1x230 V / 50/60 Hz", d.ConnVoltageController)
         Assert.Equal("3x230 V", d.MotorVoltage)
         d.Drivetype = Driveunit.Drives.driveVariMax
         Assert.Equal("VariMax100", d.ControlUnit)
