@@ -380,8 +380,10 @@ NoObject:
 
             If enuRotorStyle = Rotor.RotorStyle.Winded And blnIsHorisontal Then
 
-                ' This price is added to whatever casing price is found.
+                ' This price is added to whatever casing price is found. Without it there is no
+                ' price.
                 curBasePrice = getAccessoryPrice("Horis-Ca", Diameter)
+                If curBasePrice = -1 Then Return -1
 
             End If '##EndOfsSecIf
 
@@ -840,8 +842,8 @@ NoObject:
 
         End If '##EndOfsSecIf
 
-        ' If either rotor lookup fails, the whole price is -1.
-        If dblMatEXT = -1 Or dblMatROT = -1 Then
+        ' If either rotor lookup or the horizontal extra fails, the whole price is -1.
+        If dblMatEXT = -1 Or dblMatROT = -1 Or dblMatKOP = -1 Then
             getRotorPrice = -1
 
         Else

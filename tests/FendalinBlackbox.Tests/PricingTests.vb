@@ -5,7 +5,7 @@ Imports Xunit
 Public Class PricingTests
     Private Shared Function WriteList(ByVal dated As Date) As String
         Return PriceListFile.Write(dated,
-            {RotorRecord("OE-W-2", 1000, 5000), RotorRecord("OE-W-2", 2000, 7000), RotorRecord("WH-L", 1000, 1.2), RotorRecord("WH-L", 2000, 1.4)},
+            {RotorRecord("OE-W-2", 500, 4000), RotorRecord("OE-W-2", 1000, 5000), RotorRecord("OE-W-2", 2000, 7000), RotorRecord("WH-L", 1000, 1.2), RotorRecord("WH-L", 2000, 1.4)},
             {MotorRecord("AP56", 1500), MotorRecord("AP63", 1800)},
             {BNPRecord(1000, 400), BNPRecord(2000, 600)},
             {CasingRecord("CS", 1000, 2000), CasingRecord("CS", 1500, 3000), CasingRecord("CS-4", 1000, 2500)},
@@ -26,6 +26,9 @@ Public Class PricingTests
         ' OE-L-W-2-H: factor WH-L 1.3 times 6000, plus Horis-W 300.
         r.setRotorData("OE", 10, 1500, 1.7, 200, Rotor.RotorStyle.Winded, Rotor.RotorFoil.f70, True)
         Assert.Equal(8100, r.getPrice(Good), 6)
+        ' The list has no Horis-W below 1000 mm, so there is no price.
+        r.setRotorData("OE", 10, 800, 2.0, 200, Rotor.RotorStyle.Winded, Rotor.RotorFoil.f70, True)
+        Assert.Equal(-1, r.getPrice(Good))
     End Sub
 
     <Fact>
@@ -34,6 +37,9 @@ Public Class PricingTests
         Assert.Equal(2400, c.getPrice(Good), 6)
         c.HorizontalInstallation = True
         Assert.Equal(2550, c.getPrice(Good), 6)
+        ' No Horis-Ca below 1000 mm: no price.
+        c.Diameter = 500
+        Assert.Equal(-1, c.getPrice(Good))
         c.HorizontalInstallation = False
         c.Depth = 340
         c.Length = 1000
