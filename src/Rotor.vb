@@ -2212,11 +2212,11 @@ Failure:
             backupsupplyeff = True
         End If
 
-        ' The factor falls linearly from 1 at 2.5 m/s to 0.93 at 3.5 m/s and is held outside that
-        ' range.
+        ' Each side's factor falls linearly from 1 at 2.5 m/s to 0.93 at 3.5 m/s of its own face
+        ' velocity and is held outside that range.
         If (strType = "OM" Or strType = "OH") Then
             cSA = Interpolate(2.5, 3.5, 1, 0.93, sSupplyFaceHastighet)
-            cWA = Interpolate(2.5, 3.5, 1, 0.93, sSupplyFaceHastighet)
+            cWA = Interpolate(2.5, 3.5, 1, 0.93, sExhaustFaceHastighet)
             ' Outdoor RH below 1 % removes all OM/OH humidity transfer.
             If sOArelfukt < 1 Then
                 cSA = 0

@@ -55,6 +55,16 @@ Public Class RotorTests
     End Sub
 
     <Fact>
+    Public Sub OM_HumidityFactors_FollowEachSidesVelocity()
+        ' Supply 2.16 m/s keeps factor 1; exhaust 3.60 m/s takes 0.93. Without them the exhaust
+        ' efficiency is the supply one (before its -0.01) times the mass ratio.
+        Dim r As New Rotor
+        r.setRotorData("OM", 20, 1200, 2.0, 200)
+        Assert.Equal(0, r.setFlowData(1.2, 2, 80, 2.0, 20, 40, 101325, 0))
+        Assert.Equal(0.93 * (r.EfficiencyHumiditySupply + 0.01) * r.AirmassSupply / r.AirMassExhaust, r.EfficiencyHumidityExhaust, 6)
+    End Sub
+
+    <Fact>
     Public Sub HardWinter_Condenses()
         Assert.Equal(0, NewRotor("OT", 1400, 1.5).FreeWater)
         Assert.True(NewRotor("OT", 1400, 1.5, -30, 90, 22, 50).FreeWater > 0)
