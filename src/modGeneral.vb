@@ -66,7 +66,7 @@ Module modGeneral
         If intMaxParts <> -1 Then
             If dropRemainingParts Then
                 strParts = Split(strSeparate, strToken, intMaxParts + 1)
-                ReDim Preserve strParts(intMaxParts)
+                ReDim Preserve strParts(intMaxParts - 1)
             Else
                 strParts = Split(strSeparate, strToken, intMaxParts)
             End If

@@ -141,7 +141,7 @@ Module modPsychrometrics
         ElseIf P < 101320 Then
             fMattTemperatur = -24.576 * Math.Log(P) + 6.2152 * Math.Log(P) ^ 2 - 0.47549 * Math.Log(P) ^ 3 + 0.016186 * Math.Log(P) ^ 4 + 0.01
         ElseIf P < 1555100 Then
-            fMattTemperatur = 28.841 * Math.Log(P) + 7.0525 * Math.Log(P) ^ 2 - 0.52218 * Math.Log(P) ^ 3 + 0.016732 * Math.Log(P) ^ 4 - 0.22
+            fMattTemperatur = -28.841 * Math.Log(P) + 7.0525 * Math.Log(P) ^ 2 - 0.52218 * Math.Log(P) ^ 3 + 0.016732 * Math.Log(P) ^ 4 - 0.22
         Else
             fMattTemperatur = 6.92315986 * P ^ 0.23591451
         End If
