@@ -195,10 +195,10 @@ Public Class Rotor
 
         Do While rotorDiameter >= 400
             ' Each trial overwrites this object's rotor settings and results. After the call the
-            ' object holds the last size tried, with no leakage, depth 200, winded, f70. Well
-            ' height 1.7 falls in the wL band and 2.0 in wN, which matches the "L"/"N" letters in
-            ' the names.
-            setRotorData(RotorType, RotorRPM, rotorDiameter, CDbl(Choose(pass + 1, 1.7, 2.0, 2.7)), 200, Rotor.RotorStyle.Winded, Rotor.RotorFoil.f70, False)
+            ' object holds the last size tried, with no leakage, depth 200, f70, winded up to 2450
+            ' and sectorized above, as the names say. Well height 1.7 falls in the wL band and 2.0
+            ' in wN, which matches the "L"/"N" letters in the names.
+            setRotorData(RotorType, RotorRPM, rotorDiameter, CDbl(Choose(pass + 1, 1.7, 2.0, 2.7)), 200, If(rotorDiameter <= 2450, Rotor.RotorStyle.Winded, Rotor.RotorStyle.Sectorized), Rotor.RotorFoil.f70, False)
             If Math.Round(Me.EfficiencyTemperatureSupply, 3) < MinEfficiency Then
                 Count = Count + 1
             End If
@@ -1954,7 +1954,7 @@ Failure:
             yArr(8) = 0.985
             yArr(9) = 0.984
 
-            modSpline1D.Spline1DBuildLinear(xArr, yArr, 9, Spline1DInterpolantChanger)
+            modSpline1D.Spline1DBuildLinear(xArr, yArr, 10, Spline1DInterpolantChanger)
             cSA = cSA * modSpline1D.Spline1DCalc(Spline1DInterpolantChanger, sSupplyFaceHastighet)
             cWA = cWA * modSpline1D.Spline1DCalc(Spline1DInterpolantChanger, sExhaustFaceHastighet)
 
