@@ -78,7 +78,7 @@ Friend Class PriceList
 Whoops:
 
         ' This error ends the call silently and returns Nothing.
-        If Err.Number = vbObjectError + 1 Then
+        If Err.Number = ErrorFileNotOpened Then
             Exit Function
         End If '##EndOfsSecIf
 
@@ -116,9 +116,9 @@ Whoops:
 
         '# Check that the output position is inside the Accessories area
         If (intIndex >= ptyp_Header.pint_StartPlates) Or (intIndex < ptyp_Header.pint_StartAccessories) Then
-            ' vbObjectError + 7 marks the end of the section. Every price search catches it and
+            ' ErrorInvalidIndex marks the end of the section. Every price search catches it and
             ' jumps to its fallback label, so a scan needs no record count.
-            ThrowError(vbObjectError + 7)
+            ThrowError(ErrorInvalidIndex)
         End If '##EndOfsSecIf
 
         objPriceAccessory.pstr_Name = Trim(Mid(pstr_Contents, intIndex + 0, 8))
@@ -181,7 +181,7 @@ StopLooking:
 
 Whoops:
 
-        If Err.Number = vbObjectError + 7 Then
+        If Err.Number = ErrorInvalidIndex Then
             Resume StopLooking
         End If '##EndOfsSecIf
 
@@ -273,7 +273,7 @@ StopLooking:
 
 Whoops:
 
-        If Err.Number = vbObjectError + 7 Then
+        If Err.Number = ErrorInvalidIndex Then
             Resume StopLooking
         End If '##EndOfsSecIf
 
@@ -324,7 +324,7 @@ NoObject:
 
         '# Check that the output position is inside the Casings area
         If intIndex >= ptyp_Header.pint_StartAccessories Or intIndex < ptyp_Header.pint_StartCasings Then
-            ThrowError(vbObjectError + 7)
+            ThrowError(ErrorInvalidIndex)
         End If '##EndOfsSecIf
 
 
@@ -374,8 +374,8 @@ NoObject:
                 strTypeCode = strTypeCode & "-" & strMaterial
             End If '##EndOfsSecIf
 
-            ' "S" maps to style value 1, and any other text maps to 0.
-            enuRotorStyle = CType(If(UCase(arrTmpTokens(2)) = "S", 1, 0), Rotor.RotorStyle)
+            ' "S" maps to Sectorized, and any other text maps to Winded.
+            enuRotorStyle = If(UCase(arrTmpTokens(2)) = "S", Rotor.RotorStyle.Sectorized, Rotor.RotorStyle.Winded)
             blnIsHorisontal = (UCase(arrTmpTokens(3)) = "H")
 
             If enuRotorStyle = Rotor.RotorStyle.Winded And blnIsHorisontal Then
@@ -450,7 +450,7 @@ StopLooking:
 
 Whoops:
 
-        If Err.Number = vbObjectError + 7 Then
+        If Err.Number = ErrorInvalidIndex Then
             Resume StopLooking
         End If '##EndOfsSecIf
 
@@ -483,7 +483,7 @@ Whoops:
 
         '# Check that the output position is inside the Motors area
         If intIndex >= ptyp_Header.pint_StartBNP Or intIndex < ptyp_Header.pint_StartMotors Then
-            ThrowError(vbObjectError + 7)
+            ThrowError(ErrorInvalidIndex)
         End If '##EndOfsSecIf
 
         objPriceMotor.pstr_Name = Trim(Mid(pstr_Contents, intIndex + 0, 8))
@@ -538,7 +538,7 @@ StopLooking:
 
 Whoops:
 
-        If Err.Number = vbObjectError + 7 Then
+        If Err.Number = ErrorInvalidIndex Then
             Resume StopLooking
         End If '##EndOfsSecIf
 
@@ -559,11 +559,11 @@ Whoops:
             Exit Function
         End If '##EndOfsSecIf
 
-        intIndex = CInt(ptyp_Header.pint_StartBNP + (PostNo * objPriceBNP.BNPLength))
+        intIndex = ptyp_Header.pint_StartBNP + (PostNo * objPriceBNP.BNPLength)
 
         '# Check that the output position is inside the BNP area
         If intIndex >= ptyp_Header.pint_StartCasings Or intIndex < ptyp_Header.pint_StartBNP Then
-            ThrowError(vbObjectError + 7)
+            ThrowError(ErrorInvalidIndex)
         End If '##EndOfsSecIf
 
         objPriceBNP.pint_MinDiameter = ReadInteger(Mid(pstr_Contents, intIndex + 0, 6))
@@ -638,7 +638,7 @@ StopLooking:
 
 Whoops:
 
-        If Err.Number = vbObjectError + 7 Then
+        If Err.Number = ErrorInvalidIndex Then
             Resume StopLooking
         End If '##EndOfsSecIf
 
@@ -659,11 +659,11 @@ Whoops:
             Exit Function
         End If '##EndOfsSecIf
 
-        intIndex = CInt(ptyp_Header.pint_StartRotors + (PostNo * objPriceRotor.RotorLength))
+        intIndex = ptyp_Header.pint_StartRotors + (PostNo * objPriceRotor.RotorLength)
 
         '# Check that the output position is inside the Rotors area
         If intIndex >= ptyp_Header.pint_StartMotors Or intIndex < ptyp_Header.pint_StartRotors Then
-            ThrowError(vbObjectError + 7)
+            ThrowError(ErrorInvalidIndex)
         End If '##EndOfsSecIf
 
         ' Layout: 16 characters of material, 6 of minimum diameter, 6 of price.
@@ -752,7 +752,7 @@ Nothingfound:
 
 Whoops:
 
-        If Err.Number = vbObjectError + 7 Then
+        If Err.Number = ErrorInvalidIndex Then
             Resume Nothingfound
         End If '##EndOfsSecIf
 
@@ -938,87 +938,87 @@ NoObject:
         '############################Rotor Price List###########################
 
         'Check that the rotor price list exist on a proper offset and has a proper length
-        ptyp_Header.pint_StartRotors = CInt(ReadInteger(Mid(pstr_Contents, 39, 6)))
-        ptyp_Header.pint_LengthRotors = CInt(ReadInteger(Mid(pstr_Contents, 45, 6)))
+        ptyp_Header.pint_StartRotors = ReadInteger(Mid(pstr_Contents, 39, 6))
+        ptyp_Header.pint_LengthRotors = ReadInteger(Mid(pstr_Contents, 45, 6))
         ' Each section must start at or after the end of the one before it, and its length must be
         ' a whole number of records. With Quiet the file is only rejected. Otherwise the error
-        ' handler is dropped first, so vbObjectError + 6 reaches the caller instead of Whoops.
+        ' handler is dropped first, so ErrorInvalidFileformat reaches the caller instead of Whoops.
         If ptyp_Header.pint_StartRotors < ptyp_Header.HeaderLength Or Not ptyp_Header.pint_LengthRotors Mod sPriceRotor.RotorLength = 0 Then
             pstr_Filename = ""
             If Quiet Then Return False
             On Error GoTo 0
-            ThrowError(vbObjectError + 6)
+            ThrowError(ErrorInvalidFileformat)
 
         End If '##EndOfsSecIf
 
         '############################Motor Price List###########################
 
         'Check that the motor price list exist on a proper offset and has a proper length
-        ptyp_Header.pint_StartMotors = CInt(ReadInteger(Mid(pstr_Contents, 51, 6)))
-        ptyp_Header.pint_LengthMotors = CInt(ReadInteger(Mid(pstr_Contents, 57, 6)))
+        ptyp_Header.pint_StartMotors = ReadInteger(Mid(pstr_Contents, 51, 6))
+        ptyp_Header.pint_LengthMotors = ReadInteger(Mid(pstr_Contents, 57, 6))
         If ptyp_Header.pint_StartMotors < ptyp_Header.pint_StartRotors + ptyp_Header.pint_LengthRotors Or Not ptyp_Header.pint_LengthMotors Mod sPriceMotor.MotorLength = 0 Then
             pstr_Filename = ""
             If Quiet Then Return False
             On Error GoTo 0
-            ThrowError(vbObjectError + 6)
+            ThrowError(ErrorInvalidFileformat)
 
         End If '##EndOfsSecIf
 
         '############################BNP(CEMB) Price List###########################
 
         'Check that the BNP(CEMB) price list exist on a proper offset and has a proper length
-        ptyp_Header.pint_StartBNP = CInt(ReadInteger(Mid(pstr_Contents, 111, 6)))
-        ptyp_Header.pint_LengthBNP = CInt(ReadInteger(Mid(pstr_Contents, 117, 6)))
+        ptyp_Header.pint_StartBNP = ReadInteger(Mid(pstr_Contents, 111, 6))
+        ptyp_Header.pint_LengthBNP = ReadInteger(Mid(pstr_Contents, 117, 6))
         If ptyp_Header.pint_StartBNP < ptyp_Header.pint_StartMotors + ptyp_Header.pint_LengthMotors Or Not ptyp_Header.pint_LengthBNP Mod sPriceBNP.BNPLength = 0 Then
             pstr_Filename = ""
             If Quiet Then Return False
             On Error GoTo 0
-            ThrowError(vbObjectError + 6)
+            ThrowError(ErrorInvalidFileformat)
         End If '##EndOfsSecIf
 
         '############################Casing Price List###########################
 
         'Check that the casing price list exist on a proper offset and has a proper length
-        ptyp_Header.pint_StartCasings = CInt(ReadInteger(Mid(pstr_Contents, 63, 6)))
-        ptyp_Header.pint_LengthCasings = CInt(ReadInteger(Mid(pstr_Contents, 69, 6)))
+        ptyp_Header.pint_StartCasings = ReadInteger(Mid(pstr_Contents, 63, 6))
+        ptyp_Header.pint_LengthCasings = ReadInteger(Mid(pstr_Contents, 69, 6))
         If ptyp_Header.pint_StartCasings < ptyp_Header.pint_StartBNP + ptyp_Header.pint_LengthBNP Or Not ptyp_Header.pint_LengthCasings Mod sPriceCasing.CasingLength = 0 Then
             pstr_Filename = ""
             If Quiet Then Return False
             On Error GoTo 0
-            ThrowError(vbObjectError + 6)
+            ThrowError(ErrorInvalidFileformat)
 
         End If '##EndOfsSecIf
 
         '############################Accessory Price List########################
 
         'Check that the accessory price list exist on a proper offset and has a proper length
-        ptyp_Header.pint_StartAccessories = CInt(ReadInteger(Mid(pstr_Contents, 75, 6)))
-        ptyp_Header.pint_LengthAccessories = CInt(ReadInteger(Mid(pstr_Contents, 81, 6)))
+        ptyp_Header.pint_StartAccessories = ReadInteger(Mid(pstr_Contents, 75, 6))
+        ptyp_Header.pint_LengthAccessories = ReadInteger(Mid(pstr_Contents, 81, 6))
         If ptyp_Header.pint_StartAccessories < ptyp_Header.pint_StartCasings + ptyp_Header.pint_LengthCasings Or Not ptyp_Header.pint_LengthAccessories Mod sPriceAccessory.AccessoryLength = 0 Then
             pstr_Filename = ""
             If Quiet Then Return False
             On Error GoTo 0
-            ThrowError(vbObjectError + 6)
+            ThrowError(ErrorInvalidFileformat)
 
         End If '##EndOfsSecIf
 
         '############################Plate Price List############################
 
         'Check that the plate price list exist on a proper offset and has a proper length
-        ptyp_Header.pint_StartPlates = CInt(ReadInteger(Mid(pstr_Contents, 87, 6)))
-        ptyp_Header.pint_LengthPlates = CInt(ReadInteger(Mid(pstr_Contents, 93, 6)))
+        ptyp_Header.pint_StartPlates = ReadInteger(Mid(pstr_Contents, 87, 6))
+        ptyp_Header.pint_LengthPlates = ReadInteger(Mid(pstr_Contents, 93, 6))
         If ptyp_Header.pint_StartPlates < ptyp_Header.pint_StartAccessories + ptyp_Header.pint_LengthAccessories Or Not ptyp_Header.pint_LengthPlates Mod sPricePlate.PlateLength = 0 Then
             pstr_Filename = ""
             If Quiet Then Return False
             On Error GoTo 0
-            ThrowError(vbObjectError + 6)
+            ThrowError(ErrorInvalidFileformat)
 
         End If '##EndOfsSecIf
 
         '########################## Signature list ########################
 
-        ptyp_Header.pint_StartSignatures = CInt(ReadInteger(Mid(pstr_Contents, 99, 6)))
-        ptyp_Header.pint_LengthSignatures = CInt(ReadInteger(Mid(pstr_Contents, 105, 6)))
+        ptyp_Header.pint_StartSignatures = ReadInteger(Mid(pstr_Contents, 99, 6))
+        ptyp_Header.pint_LengthSignatures = ReadInteger(Mid(pstr_Contents, 105, 6))
         ' Mid positions start at 1, so the signatures may end exactly at pint_Filelength + 1. For
         ' example, a 3000-character file can hold start 2901 with length 100. Each signature entry
         ' takes 50 characters.
@@ -1026,7 +1026,7 @@ NoObject:
             pstr_Filename = ""
             If Quiet Then Return False
             On Error GoTo 0
-            ThrowError(vbObjectError + 6)
+            ThrowError(ErrorInvalidFileformat)
 
         End If '##EndOfsSecIf
 
@@ -1042,7 +1042,7 @@ NoObject:
             pstr_Filename = ""
             If Quiet Then Return False
             On Error GoTo 0
-            ThrowError(vbObjectError + 9)
+            ThrowError(ErrorPricelistTooOld)
 
         End If '##EndOfsSecIf
 
@@ -1060,7 +1060,7 @@ Whoops:
 
     ''' <summary>
     ''' Six characters hold a value in thousandths, for example 123456 reads as 123.456. A record
-    ''' running past the end of the contents gives a shorter Mid result and throws vbObjectError + 2
+    ''' running past the end of the contents gives a shorter Mid result and throws ErrorStringLengthMissmatch
     ''' here.
     ''' </summary>
     Function ReadFloat(ByVal C As String) As Double
@@ -1069,7 +1069,7 @@ Whoops:
 
         'check length of C
         If Len(C) < 6 Then
-            ThrowError(vbObjectError + 2)
+            ThrowError(ErrorStringLengthMissmatch)
 
         End If '##EndOfsSecIf
         'Convert the contents of C
@@ -1083,11 +1083,11 @@ Whoops:
 
         'check length of C
         If Len(C) < 6 Then
-            ThrowError(vbObjectError + 2)
+            ThrowError(ErrorStringLengthMissmatch)
         End If '##EndOfsSecIf
         'Convert the contents of C
 
-        ReadInteger = CInt(StringToLong2(C))
+        ReadInteger = StringToLong2(C)
 
     End Function
 
@@ -1101,7 +1101,7 @@ Whoops:
 Whoops:
 
         ' This error returns Nothing without logging.
-        If Err.Number = vbObjectError + 1 Then
+        If Err.Number = ErrorFileNotOpened Then
             Exit Function
         End If '##EndOfsSecIf
         traceErr("get pricelist ID", VB.Err)
@@ -1123,7 +1123,7 @@ Whoops:
 
 Whoops:
 
-        If Err.Number = vbObjectError + 1 Then
+        If Err.Number = ErrorFileNotOpened Then
             Exit Function
         End If '##EndOfsSecIf
 
@@ -1147,7 +1147,7 @@ Whoops:
 
 Whoops:
 
-        If Err.Number = vbObjectError + 1 Then
+        If Err.Number = ErrorFileNotOpened Then
             Exit Function
 
         End If '##EndOfsSecIf
@@ -1173,7 +1173,7 @@ Whoops:
 
 Whoops:
 
-        If Err.Number = vbObjectError + 1 Then
+        If Err.Number = ErrorFileNotOpened Then
             Exit Function
         End If '##EndOfsSecIf
 

@@ -213,13 +213,13 @@ Public Class Rotor
                 ' Shifts the pass's four slots up by one. Slot pass*4 always holds the newest,
                 ' smallest diameter, and the oldest entry at pass*4+3 is dropped.
                 For i = 3 To 1 Step -1
-                    rUArr(CInt(pass * 4 + i)).typeString = rUArr(CInt(pass * 4 + i - 1)).typeString
-                    rUArr(CInt(pass * 4 + i)).Efficiency = rUArr(CInt(pass * 4 + i - 1)).Efficiency
-                    rUArr(CInt(pass * 4 + i)).PressureDrop = rUArr(CInt(pass * 4 + i - 1)).PressureDrop
+                    rUArr(pass * 4 + i).typeString = rUArr(pass * 4 + i - 1).typeString
+                    rUArr(pass * 4 + i).Efficiency = rUArr(pass * 4 + i - 1).Efficiency
+                    rUArr(pass * 4 + i).PressureDrop = rUArr(pass * 4 + i - 1).PressureDrop
                 Next i
-                rUArr(CInt(pass * 4)).typeString = RotorType & "-" & CStr(Choose(pass + 1, "L", "N", "H")) & If(rotorDiameter <= 2450, "-W-", "-S-") & rotorDiameter
-                rUArr(CInt(pass * 4)).Efficiency = Math.Round(Me.EfficiencyTemperatureSupply, 3)
-                rUArr(CInt(pass * 4)).PressureDrop = Math.Round(Me.PressuredropSupply)
+                rUArr(pass * 4).typeString = RotorType & "-" & CStr(Choose(pass + 1, "L", "N", "H")) & If(rotorDiameter <= 2450, "-W-", "-S-") & rotorDiameter
+                rUArr(pass * 4).Efficiency = Math.Round(Me.EfficiencyTemperatureSupply, 3)
+                rUArr(pass * 4).PressureDrop = Math.Round(Me.PressuredropSupply)
             End If
 
             ' After the second size below MinEfficiency, the search restarts at the largest
@@ -363,9 +363,8 @@ Failure:
         If Not IsNothing(rStyle) Then udtStyle = rStyle
         If Not IsNothing(rFoil) Then udtFoil = rFoil
         bHoriz = bHorizontal
-        ' Any depth other than 100, 150 or 250 maps to d200. The integers 0–3 must follow
-        ' RotorDepth order.
-        udtDepth = CType(If(dRotorDjup = 100, 0, If(dRotorDjup = 150, 1, If(dRotorDjup = 250, 3, 2))), RotorDepth)
+        ' Any depth other than 100, 150 or 250 maps to d200.
+        udtDepth = If(dRotorDjup = 100, RotorDepth.d100, If(dRotorDjup = 150, RotorDepth.d150, If(dRotorDjup = 250, RotorDepth.d250, RotorDepth.d200)))
 
         'Sätter upp wellheight
         If dRotorWellHöjd < 1.65 Then
