@@ -30,12 +30,12 @@ Public Class Rotor
     ''' The order matters: pass is used as a number in pass*4, pass+1 for Choose and pass-1 to step
     ''' down.
     ''' </summary>
-    Private Enum whS
+    Private Enum WellHeightPass
         Low
         std
         Hig
     End Enum
-    Private Structure rU
+    Private Structure RotorCandidate
         Dim typeString As String
         Dim Efficiency As Double
         Dim PressureDrop As Double
@@ -165,8 +165,8 @@ Public Class Rotor
         Dim standardtempOnly As Boolean
         ' Four slots per pass. Pass Low uses 0-3 and std uses 4-7. pass starts at std and only
         ' ever decreases, so Hig would index past the array.
-        Dim rUArr(2 * 4 - 1) As rU
-        Dim pass As whS
+        Dim rUArr(2 * 4 - 1) As RotorCandidate
+        Dim pass As WellHeightPass
 
         ' An unknown RotorType raises from setRotorData and lands in Failure. Failure returns
         ' False with "number: description".
@@ -177,7 +177,7 @@ Public Class Rotor
         MinEfficiency = Math.Round(MinEfficiency, 3)
         ' Allows pressure drops up to 15 % over the requested limit.
         MaxPressureDrop = MaxPressureDrop * 1.15
-        pass = whS.std
+        pass = WellHeightPass.std
 
         If bolSetFlode = False Then
             SuggestedRotors = "Flow data not set"
@@ -226,10 +226,10 @@ Public Class Rotor
             ' diameter with the next lower well height. It stops instead if the pressure drop is
             ' already too high or the Low pass is done.
             If (Math.Round(Me.EfficiencyTemperatureSupply, 3) < MinEfficiency) And Count >= 2 Then
-                If Math.Round(Me.PressuredropSupply) <= MaxPressureDrop And pass <> whS.Low Then
+                If Math.Round(Me.PressuredropSupply) <= MaxPressureDrop And pass <> WellHeightPass.Low Then
                     Count = 0
                     rotorDiameter = intDia
-                    pass = CType(pass - 1, whS)
+                    pass = CType(pass - 1, WellHeightPass)
                     Continue Do
                 End If
                 Exit Do
@@ -583,7 +583,7 @@ Failure:
     End Function
 
     Function getWeight() As Double
-        Dim rotVolym, rotAxelVolym, rotTotalVolym, densitet As Double
+        Dim rotVolym, rotAxelVolym, rotTotalVikt, densitet As Double
 
         If Not bolSetRotor Then
             Return 0
@@ -598,7 +598,7 @@ Failure:
             densitet = densitet / 2700 * dRotorDensitet
             rotVolym = 3.141592654 * ((dDiameter / 2000) ^ 2)
             rotAxelVolym = 3.141592654 * (dDiameter / 1000)
-            Const RotorFrameMetersPerDm As Double = 7.04
+            Const RotorFrameWeightPerMeter As Double = 7.04
 
             Dim frame As Double
             Dim axle As Double
@@ -611,11 +611,11 @@ Failure:
             If udtStyle = RotorStyle.Sectorized Then
                 'Beräknar vikten av ramarna
                 If dDiameter < 1700 Then
-                    frame = (dDiameter / 1000) * RotorFrameMetersPerDm * 2
+                    frame = (dDiameter / 1000) * RotorFrameWeightPerMeter * 2
                 ElseIf dDiameter < 2800 Then
-                    frame = (dDiameter / 1000) * RotorFrameMetersPerDm * 3
+                    frame = (dDiameter / 1000) * RotorFrameWeightPerMeter * 3
                 ElseIf dDiameter < 3500 Then
-                    frame = (dDiameter / 1000) * RotorFrameMetersPerDm * 4
+                    frame = (dDiameter / 1000) * RotorFrameWeightPerMeter * 4
                 Else
                     ' Above 3500 mm the frame uses 10.56 per metre instead of 7.04.
                     frame = (dDiameter / 1000) * 10.56 * 4
@@ -643,70 +643,70 @@ Failure:
             End If
 
             ' The 250 depth keeps full weight.
-            rotTotalVolym = rotVolym * densitet + axle + frame + motorwheels + ExtraWeight
+            rotTotalVikt = rotVolym * densitet + axle + frame + motorwheels + ExtraWeight
 
             If dRotorDjup = 100 Then
-                rotTotalVolym = rotTotalVolym / 2
+                rotTotalVikt = rotTotalVikt / 2
             ElseIf dRotorDjup = 150 Then
-                rotTotalVolym = rotTotalVolym * 0.75
+                rotTotalVikt = rotTotalVikt * 0.75
             End If
 
             ' A winded 100 mm rotor ends at 0.5 × 0.9 = 0.45 of full weight.
             If udtStyle = RotorStyle.Winded Then
-                If dRotorDjup < 250 Then rotTotalVolym = rotTotalVolym * 0.9
+                If dRotorDjup < 250 Then rotTotalVikt = rotTotalVikt * 0.9
             End If
 
-            getWeight = rotTotalVolym
+            getWeight = rotTotalVikt
         End If
     End Function
 
     Friend Function getSectorCount() As Short
-        Dim sectorSize As Short
+        Dim sectorCount As Short
 
         ' 0 for winded rotors and outside 400–5030 mm. getSectorWeight then returns 0.
         If udtStyle = RotorStyle.Sectorized Then
             If dDiameter < 400 Then
-                sectorSize = 0
+                sectorCount = 0
             ElseIf dDiameter < 1700 Then
-                sectorSize = 4
+                sectorCount = 4
             ElseIf dDiameter < 2700 Then
-                sectorSize = 6
+                sectorCount = 6
             ElseIf dDiameter < 3550 Then
-                sectorSize = 8
+                sectorCount = 8
             ElseIf dDiameter < 4600 Then
-                sectorSize = 16
+                sectorCount = 16
             ElseIf dDiameter < 5031 Then
-                sectorSize = 24
+                sectorCount = 24
             Else
-                sectorSize = 0
+                sectorCount = 0
             End If
         Else
-            sectorSize = 0
+            sectorCount = 0
         End If
 
-        getSectorCount = sectorSize
+        getSectorCount = sectorCount
     End Function
     Friend Function getSectorWeight() As Integer
         Dim SectorWeight, oneSectorWeight As Double
-        Dim Iwellheight As Integer
+        Dim WeightPerArea As Integer
         Dim counts As Integer
 
         If udtWell = Rotor.RotorWellHeight.wXL Then
-            Iwellheight = If(udtFoil = Rotor.RotorFoil.f100, 87, 52)
+            WeightPerArea = If(udtFoil = Rotor.RotorFoil.f100, 87, 52)
         ElseIf udtWell = Rotor.RotorWellHeight.wSL Then
-            Iwellheight = If(udtFoil = Rotor.RotorFoil.f100, 83, 49)
+            WeightPerArea = If(udtFoil = Rotor.RotorFoil.f100, 83, 49)
         ElseIf udtWell = Rotor.RotorWellHeight.wL Then
-            Iwellheight = If(udtFoil = Rotor.RotorFoil.f100, 78, 45)
+            WeightPerArea = If(udtFoil = Rotor.RotorFoil.f100, 78, 45)
         ElseIf udtWell = Rotor.RotorWellHeight.wN Then
-            Iwellheight = If(udtFoil = Rotor.RotorFoil.f100, 65, 38)
+            WeightPerArea = If(udtFoil = Rotor.RotorFoil.f100, 65, 38)
         ElseIf udtWell = Rotor.RotorWellHeight.wH Then
-            Iwellheight = If(udtFoil = Rotor.RotorFoil.f100, 50, 30)
+            WeightPerArea = If(udtFoil = Rotor.RotorFoil.f100, 50, 30)
         Else
-            Iwellheight = 0
+            WeightPerArea = 0
         End If
 
         ' Example: 2000 mm, wN, f70 gives 0.25 × 4 × π × 38 = 119.4. Over six sectors that is 20.
-        SectorWeight = 0.25 * ((dDiameter / 1000) ^ 2) * Pi() * Iwellheight
+        SectorWeight = 0.25 * ((dDiameter / 1000) ^ 2) * Pi() * WeightPerArea
         'get sector counts
         counts = getSectorCount()
         If counts > 0 Then
@@ -1136,8 +1136,8 @@ Failure:
         Dim alfa As Double
         Dim PCorrT, PCorrH As Double
         Dim cSA, cWA, cEF As Double
-        Dim backupsupplyeff, backupexhausteff As Boolean
-        Dim backupemissionvalue As Boolean
+        Dim rebuildSupply, rebuildExhaust As Boolean
+        Dim wasteNearSaturation As Boolean
         Dim L201 As Double
         Dim Temperatur, RelFukt, AbsFukt, Densitet, Entalpi As Double
         Dim SuggestSize As Double
@@ -1147,25 +1147,24 @@ Failure:
         Dim uOA, uEA, uMix, TempMid, RelFuktMid, uMid As Double
         Dim w, x, y, V_ud, V_ut, V_ms As Double
         Dim FreeArea, FS, Eud, FEA, ES As Double
-        Dim SectorSizetmp, SectorSize, FaceArea As Double
+        Dim HubDiameter, FaceArea As Double
         Dim ReFS, ReEA As Double
         Dim aZ, aU As Double
         Dim cSATemp, cSAHumi, cSATempLow, cSAHumiLow, cWATemp, cWAHumi As Double
         Dim SAAbsMax, WAAbsMax, dSAFukt, dWAFukt, SA_c, EA_c, TotalFukt, V_mt As Double
         Dim ZFactor As Double
-        Dim SolidSub As Double
-        Dim Exstro, baktro As Double
-        Dim L_1 As Integer
+        Dim AdjustedFuktEff As Double
+        Dim SupplyDropPerVelocity, ExhaustDropPerVelocity As Double
+        Dim LeakagePercent As Integer
         Dim Radius, u_0, h_ud, A_ud, P_ud, Y21 As Double
         Dim CorrOA, CorrES As Double
         Dim DiffPress As Integer
         Dim minoaea, T1Korr As Double
-        Dim ByteEff, eff_Out As Double
+        Dim ReferenceEff, ReferencePressureDrop As Double
         Dim DPLimit1, DPLimit2 As Double
-        Dim ErrorNumber As Integer
         Dim xArr() As Double
         Dim yArr() As Double
-        Dim Spline1DInterpolantChanger As New Spline1DInterpolant
+        Dim SplineInterpolant As New Spline1DInterpolant
 
         ReDim xArr(10)
         ReDim yArr(10)
@@ -1317,34 +1316,32 @@ Failure:
         ' deduction.
         If udtStyle = RotorStyle.Sectorized Then
             'Navets storlek
-            SectorSizetmp = dDiameter
-            If SectorSizetmp < 2150 Then
-                SectorSize = 320
-            ElseIf SectorSizetmp < 3000 Then
-                SectorSize = 420
-            ElseIf SectorSizetmp < 3500 Then
-                SectorSize = 520
-            ElseIf SectorSizetmp < 4250 Then
-                SectorSize = 580
-            ElseIf SectorSizetmp <= 5050 Then
-                SectorSize = 780
+            If dDiameter < 2150 Then
+                HubDiameter = 320
+            ElseIf dDiameter < 3000 Then
+                HubDiameter = 420
+            ElseIf dDiameter < 3500 Then
+                HubDiameter = 520
+            ElseIf dDiameter < 4250 Then
+                HubDiameter = 580
+            ElseIf dDiameter <= 5050 Then
+                HubDiameter = 780
             Else
-                SectorSize = 0
+                HubDiameter = 0
             End If
         Else
-            SectorSizetmp = dDiameter
-            If SectorSizetmp < 1000 Then
-                SectorSize = 100
-            ElseIf SectorSizetmp < 1500 Then
-                SectorSize = 160
-            ElseIf SectorSizetmp <= 2850 Then
-                SectorSize = 320
+            If dDiameter < 1000 Then
+                HubDiameter = 100
+            ElseIf dDiameter < 1500 Then
+                HubDiameter = 160
+            ElseIf dDiameter <= 2850 Then
+                HubDiameter = 320
             Else
-                SectorSize = 0
+                HubDiameter = 0
             End If
         End If
 
-        FaceArea = 3.14 * ((dDiameter / 1000) ^ 2 - (SectorSize / 1000) ^ 2) / 4
+        FaceArea = 3.14 * ((dDiameter / 1000) ^ 2 - (HubDiameter / 1000) ^ 2) / 4
 
         ' Each airstream passes half of the face. Example: 1000 mm winded with a 100 mm hub gives
         ' 0.777 m², so 1 m³/s gives 2.57 m/s.
@@ -1511,12 +1508,12 @@ Failure:
         End If
 
         ' This reads the waste RH from before the saturation handling, not the value recomputed
-        ' next. At 2045 it removes 0.1 from the humidity efficiency of every type except OM and
+        ' next. Further down it removes 0.1 from the humidity efficiency of every type except OM and
         ' OH.
         If sWARelFukt > 95 Then
-            backupemissionvalue = True
+            wasteNearSaturation = True
         Else
-            backupemissionvalue = False
+            wasteNearSaturation = False
         End If
 
         sWARelFukt = fRelFukt(sLuftTryck, sWATemperatur, sWAAbsFukt)
@@ -1605,9 +1602,9 @@ Failure:
                 End If
                 ' The point count passed matches the four x values set above. The rest of the
                 ' arrays are filler.
-                modSpline1D.Spline1DBuildLinear(xArr, yArr, 4, Spline1DInterpolantChanger)
-                PCorrT = PCorrT * modSpline1D.Spline1DCalc(Spline1DInterpolantChanger, sSupplyFaceHastighet)
-                PCorrH = PCorrH * modSpline1D.Spline1DCalc(Spline1DInterpolantChanger, sExhaustFaceHastighet)
+                modSpline1D.Spline1DBuildLinear(xArr, yArr, 4, SplineInterpolant)
+                PCorrT = PCorrT * modSpline1D.Spline1DCalc(SplineInterpolant, sSupplyFaceHastighet)
+                PCorrH = PCorrH * modSpline1D.Spline1DCalc(SplineInterpolant, sExhaustFaceHastighet)
             ElseIf strType = "OE" Then
                 FillArray(xArr, 0)
                 FillArray(yArr, 1)
@@ -1630,9 +1627,9 @@ Failure:
                 End If
 
 
-                modSpline1D.Spline1DBuildLinear(xArr, yArr, 4, Spline1DInterpolantChanger)
-                PCorrT = PCorrT * modSpline1D.Spline1DCalc(Spline1DInterpolantChanger, sSupplyFaceHastighet)
-                PCorrH = PCorrH * modSpline1D.Spline1DCalc(Spline1DInterpolantChanger, sExhaustFaceHastighet)
+                modSpline1D.Spline1DBuildLinear(xArr, yArr, 4, SplineInterpolant)
+                PCorrT = PCorrT * modSpline1D.Spline1DCalc(SplineInterpolant, sSupplyFaceHastighet)
+                PCorrH = PCorrH * modSpline1D.Spline1DCalc(SplineInterpolant, sExhaustFaceHastighet)
             End If
         Else
             ' For OM/OH the band factors are not used. PCorr is replaced by 1.02 × the depth and
@@ -1662,9 +1659,9 @@ Failure:
                 yArr(2) = If(udtWell = Rotor.RotorWellHeight.wXL, 1.0123, If(udtWell = Rotor.RotorWellHeight.wL, 1.01, If(udtWell = Rotor.RotorWellHeight.wN, 1.0093, If(udtWell = Rotor.RotorWellHeight.wH, 1.0125, 1))))
                 yArr(3) = If(udtWell = Rotor.RotorWellHeight.wXL, 1.0085, If(udtWell = Rotor.RotorWellHeight.wL, 1.0106, If(udtWell = Rotor.RotorWellHeight.wN, 1.0126, If(udtWell = Rotor.RotorWellHeight.wH, 1.009, 1))))
             End If
-            modSpline1D.Spline1DBuildLinear(xArr, yArr, 4, Spline1DInterpolantChanger)
-            PCorrT = 1.02 * modSpline1D.Spline1DCalc(Spline1DInterpolantChanger, sSupplyFaceHastighet)
-            PCorrH = 1.02 * modSpline1D.Spline1DCalc(Spline1DInterpolantChanger, sExhaustFaceHastighet)
+            modSpline1D.Spline1DBuildLinear(xArr, yArr, 4, SplineInterpolant)
+            PCorrT = 1.02 * modSpline1D.Spline1DCalc(SplineInterpolant, sSupplyFaceHastighet)
+            PCorrH = 1.02 * modSpline1D.Spline1DCalc(SplineInterpolant, sExhaustFaceHastighet)
         End If
 
         ' The factor is applied first and AddToPD after. Example: raw 80, factor 1.3, PCorr 0.95
@@ -1807,9 +1804,9 @@ Failure:
                     yArr(4) = 0.929
                     yArr(5) = 0.933
             End Select
-            modSpline1D.Spline1DBuildLinear(xArr, yArr, 6, Spline1DInterpolantChanger)
-            sSupplyTryckfall = sSupplyTryckfall * modSpline1D.Spline1DCalc(Spline1DInterpolantChanger, sSupplyFaceHastighet)
-            sExhaustTryckfall = sExhaustTryckfall * modSpline1D.Spline1DCalc(Spline1DInterpolantChanger, sExhaustFaceHastighet)
+            modSpline1D.Spline1DBuildLinear(xArr, yArr, 6, SplineInterpolant)
+            sSupplyTryckfall = sSupplyTryckfall * modSpline1D.Spline1DCalc(SplineInterpolant, sSupplyFaceHastighet)
+            sExhaustTryckfall = sExhaustTryckfall * modSpline1D.Spline1DCalc(SplineInterpolant, sExhaustFaceHastighet)
         End If
 
         If strType = "OE" And udtWell = Rotor.RotorWellHeight.wN Then
@@ -1817,7 +1814,7 @@ Failure:
             sExhaustTryckfall = sExhaustTryckfall * 1.18
         End If
 
-        ' OM with wL stacks a velocity band here and 0.975 at 1745. At 3.5 m/s the result is 1.13
+        ' OM with wL stacks a velocity band here and 0.975 further down. At 3.5 m/s the result is 1.13
         ' × 0.975 = 1.101.
         If strType = "OM" Then
             If udtWell = Rotor.RotorWellHeight.wL Then
@@ -1927,7 +1924,7 @@ Failure:
         cSA = 1
         cWA = 1
         ' cSA and cWA collect multiplicative factors and cEF collects additive offsets. Both are
-        ' applied at 2027.
+        ' applied further down.
         If udtWell = Rotor.RotorWellHeight.wXL Then
             FillArray(xArr, 0)
             FillArray(yArr, 1)
@@ -1953,9 +1950,9 @@ Failure:
             yArr(8) = 0.985
             yArr(9) = 0.984
 
-            modSpline1D.Spline1DBuildLinear(xArr, yArr, 10, Spline1DInterpolantChanger)
-            cSA = cSA * modSpline1D.Spline1DCalc(Spline1DInterpolantChanger, sSupplyFaceHastighet)
-            cWA = cWA * modSpline1D.Spline1DCalc(Spline1DInterpolantChanger, sExhaustFaceHastighet)
+            modSpline1D.Spline1DBuildLinear(xArr, yArr, 10, SplineInterpolant)
+            cSA = cSA * modSpline1D.Spline1DCalc(SplineInterpolant, sSupplyFaceHastighet)
+            cWA = cWA * modSpline1D.Spline1DCalc(SplineInterpolant, sExhaustFaceHastighet)
 
         End If
 
@@ -1988,9 +1985,9 @@ Failure:
                 End If
             End If
 
-            modSpline1D.Spline1DBuildLinear(xArr, yArr, 4, Spline1DInterpolantChanger)
-            cSA = cSA * modSpline1D.Spline1DCalc(Spline1DInterpolantChanger, sSupplyFaceHastighet)
-            cWA = cWA * modSpline1D.Spline1DCalc(Spline1DInterpolantChanger, sExhaustFaceHastighet)
+            modSpline1D.Spline1DBuildLinear(xArr, yArr, 4, SplineInterpolant)
+            cSA = cSA * modSpline1D.Spline1DCalc(SplineInterpolant, sSupplyFaceHastighet)
+            cWA = cWA * modSpline1D.Spline1DCalc(SplineInterpolant, sExhaustFaceHastighet)
         End If
 
         ' OM/OH lose 0.01 directly, before the factors are applied.
@@ -2017,9 +2014,9 @@ Failure:
                 yArr(3) = If(udtWell = Rotor.RotorWellHeight.wXL, 0.987, If(udtWell = Rotor.RotorWellHeight.wL, 0.986, If(udtWell = Rotor.RotorWellHeight.wH, 0.991, 1)))
             End If
 
-            modSpline1D.Spline1DBuildLinear(xArr, yArr, 4, Spline1DInterpolantChanger)
-            cSA = cSA * modSpline1D.Spline1DCalc(Spline1DInterpolantChanger, sSupplyFaceHastighet)
-            cWA = cWA * modSpline1D.Spline1DCalc(Spline1DInterpolantChanger, sExhaustFaceHastighet)
+            modSpline1D.Spline1DBuildLinear(xArr, yArr, 4, SplineInterpolant)
+            cSA = cSA * modSpline1D.Spline1DCalc(SplineInterpolant, sSupplyFaceHastighet)
+            cWA = cWA * modSpline1D.Spline1DCalc(SplineInterpolant, sExhaustFaceHastighet)
         End If
 
         If udtWell = Rotor.RotorWellHeight.wSL Then
@@ -2068,12 +2065,12 @@ Failure:
                     yArr(4) = 0.968
                     yArr(5) = 0.965
             End Select
-            modSpline1D.Spline1DBuildLinear(xArr, yArr, 6, Spline1DInterpolantChanger)
-            cSA = cSA * modSpline1D.Spline1DCalc(Spline1DInterpolantChanger, sSupplyFaceHastighet)
-            cWA = cWA * modSpline1D.Spline1DCalc(Spline1DInterpolantChanger, sExhaustFaceHastighet)
+            modSpline1D.Spline1DBuildLinear(xArr, yArr, 6, SplineInterpolant)
+            cSA = cSA * modSpline1D.Spline1DCalc(SplineInterpolant, sSupplyFaceHastighet)
+            cWA = cWA * modSpline1D.Spline1DCalc(SplineInterpolant, sExhaustFaceHastighet)
         End If
 
-        ' Below 1.5 m/s every well except XL loses 2 %. OK loses another 2 % at 1929, so 0.98² =
+        ' Below 1.5 m/s every well except XL loses 2 %. OK loses another 2 % just below, so 0.98² =
         ' 0.9604.
         If udtWell = Rotor.RotorWellHeight.wSL Or udtWell = Rotor.RotorWellHeight.wL Or udtWell = Rotor.RotorWellHeight.wN Or udtWell = Rotor.RotorWellHeight.wH Then
             If sSupplyFaceHastighet < 1.5 Then
@@ -2204,11 +2201,11 @@ Failure:
 
         sExhaustFuktEff = (sWAAbsFukt - sEAAbsFukt) / (sOAAbsFukt - sEAAbsFukt)
 
-        backupsupplyeff = False
-        backupexhausteff = False
-        If (backupemissionvalue) And (strType <> "OM") And (strType <> "OH") Then
+        rebuildSupply = False
+        rebuildExhaust = False
+        If (wasteNearSaturation) And (strType <> "OM") And (strType <> "OH") Then
             sSupplyFuktEff = sSupplyFuktEff - 0.1
-            backupsupplyeff = True
+            rebuildSupply = True
         End If
 
         ' Each side's factor falls linearly from 1 at 2.5 m/s to 0.93 at 3.5 m/s of its own face
@@ -2230,11 +2227,11 @@ Failure:
             sSupplyFuktEff = sSupplyFuktEff * cSA
             sSupplyFuktEff = sSupplyFuktEff - 0.01
             If (strType = "OH") Then sSupplyFuktEff = sSupplyFuktEff * 0.62
-            backupsupplyeff = True
+            rebuildSupply = True
 
             sExhaustFuktEff = sExhaustFuktEff * cWA
             If strType = "OH" Then sExhaustFuktEff = sExhaustFuktEff * 0.62
-            backupexhausteff = True
+            rebuildExhaust = True
         End If
 
         ' These tables replace cSA rather than multiplying it.
@@ -2300,13 +2297,13 @@ Failure:
                     yArr(4) = 0.966
                     yArr(5) = 0.963
             End Select
-            modSpline1D.Spline1DBuildLinear(xArr, yArr, 6, Spline1DInterpolantChanger)
-            cSA = modSpline1D.Spline1DCalc(Spline1DInterpolantChanger, sSupplyFaceHastighet)
-            cWA = modSpline1D.Spline1DCalc(Spline1DInterpolantChanger, sExhaustFaceHastighet)
+            modSpline1D.Spline1DBuildLinear(xArr, yArr, 6, SplineInterpolant)
+            cSA = modSpline1D.Spline1DCalc(SplineInterpolant, sSupplyFaceHastighet)
+            cWA = modSpline1D.Spline1DCalc(SplineInterpolant, sExhaustFaceHastighet)
             sSupplyFuktEff = sSupplyFuktEff * cSA
-            backupsupplyeff = True
+            rebuildSupply = True
             sExhaustFuktEff = sExhaustFuktEff * cWA
-            backupexhausteff = True
+            rebuildExhaust = True
         End If
 
         ' Humidity speed polynomials. Non-hygro at 5 rpm gives 0.508 and hygro gives 0.603.
@@ -2331,9 +2328,9 @@ Failure:
             End Select
             If ZFactor <> 1 Then
                 sSupplyFuktEff = sSupplyFuktEff * ZFactor
-                backupsupplyeff = True
+                rebuildSupply = True
                 sExhaustFuktEff = sExhaustFuktEff * ZFactor
-                backupexhausteff = True
+                rebuildExhaust = True
             End If
         End If
 
@@ -2362,24 +2359,24 @@ Failure:
 
         If cEF <> 0 Then
             sSupplyFuktEff = sSupplyFuktEff + cEF
-            backupsupplyeff = True
+            rebuildSupply = True
             sExhaustFuktEff = sExhaustFuktEff + cEF
 
-            backupexhausteff = True
+            rebuildExhaust = True
         End If
 
         If strType = "OM" And sOAtemperatur > sEAtemperatur Then
             sSupplyFuktEff = sSupplyFuktEff - 0.02
-            backupsupplyeff = True
+            rebuildSupply = True
             sExhaustFuktEff = sExhaustFuktEff - 0.02
-            backupexhausteff = True
+            rebuildExhaust = True
         End If
 
         If dRotorDjup = 200 And strType = "OC" Then
             sSupplyFuktEff = sSupplyFuktEff * 0.93
-            backupsupplyeff = True
+            rebuildSupply = True
             sExhaustFuktEff = sExhaustFuktEff * 0.93
-            backupexhausteff = True
+            rebuildExhaust = True
         End If
 
 
@@ -2400,53 +2397,53 @@ Failure:
             yArr(3) = 0.95
             yArr(4) = 0.95
 
-            modSpline1D.Spline1DBuildLinear(xArr, yArr, 5, Spline1DInterpolantChanger)
-            cSA = modSpline1D.Spline1DCalc(Spline1DInterpolantChanger, sSupplyFaceHastighet)
-            cWA = modSpline1D.Spline1DCalc(Spline1DInterpolantChanger, sExhaustFaceHastighet)
+            modSpline1D.Spline1DBuildLinear(xArr, yArr, 5, SplineInterpolant)
+            cSA = modSpline1D.Spline1DCalc(SplineInterpolant, sSupplyFaceHastighet)
+            cWA = modSpline1D.Spline1DCalc(SplineInterpolant, sExhaustFaceHastighet)
             cSA = cSA * 0.93
             cWA = cWA * 0.93
 
             sSupplyFuktEff = sSupplyFuktEff * cSA
-            backupsupplyeff = True
+            rebuildSupply = True
             sExhaustFuktEff = sExhaustFuktEff * cWA
-            backupexhausteff = True
+            rebuildExhaust = True
         End If
 
         If dRotorDjup = 100 And udtWell = Rotor.RotorWellHeight.wSL And strType = "OM" Then
             If sOAtemperatur > sEAtemperatur Then
                 If (sSupplyFaceHastighet > 1.9 And sSupplyFaceHastighet < 2.9) Then
                     sSupplyFuktEff = sSupplyFuktEff - 0.03
-                    backupsupplyeff = True
+                    rebuildSupply = True
                     sExhaustFuktEff = sExhaustFuktEff - 0.03
-                    backupexhausteff = True
+                    rebuildExhaust = True
                 End If
             Else
                 sSupplyFuktEff = sSupplyFuktEff * 1.02
-                backupsupplyeff = True
+                rebuildSupply = True
                 sExhaustFuktEff = sExhaustFuktEff * 1.02
-                backupexhausteff = True
+                rebuildExhaust = True
             End If
         End If
 
         If strType = "OE" And sOAtemperatur > sEAtemperatur Then
             sSupplyFuktEff = sSupplyFuktEff + 0.08
-            backupsupplyeff = True
+            rebuildSupply = True
             sExhaustFuktEff = sExhaustFuktEff + 0.08
-            backupexhausteff = True
+            rebuildExhaust = True
         End If
 
         If strType = "OT" And udtWell = Rotor.RotorWellHeight.wSL Then
             sSupplyFuktEff = sSupplyFuktEff - 0.05
-            backupsupplyeff = True
+            rebuildSupply = True
             sExhaustFuktEff = sExhaustFuktEff - 0.05
-            backupexhausteff = True
+            rebuildExhaust = True
         End If
 
         If strType = "OH" And sOAtemperatur > sEAtemperatur Then
             sSupplyFuktEff = sSupplyFuktEff + 0.21
-            backupsupplyeff = True
+            rebuildSupply = True
             sExhaustFuktEff = sExhaustFuktEff + 0.21
-            backupexhausteff = True
+            rebuildExhaust = True
         End If
 
         'Correction depending on face velocity.
@@ -2476,13 +2473,13 @@ Failure:
             yArr(8) = -0.1
             yArr(9) = -0.1
 
-            modSpline1D.Spline1DBuildLinear(xArr, yArr, 10, Spline1DInterpolantChanger)
-            cSA = modSpline1D.Spline1DCalc(Spline1DInterpolantChanger, sSupplyFaceHastighet)
-            cWA = modSpline1D.Spline1DCalc(Spline1DInterpolantChanger, sExhaustFaceHastighet)
+            modSpline1D.Spline1DBuildLinear(xArr, yArr, 10, SplineInterpolant)
+            cSA = modSpline1D.Spline1DCalc(SplineInterpolant, sSupplyFaceHastighet)
+            cWA = modSpline1D.Spline1DCalc(SplineInterpolant, sExhaustFaceHastighet)
             sSupplyFuktEff = sSupplyFuktEff + cSA
-            backupsupplyeff = True
+            rebuildSupply = True
             sExhaustFuktEff = sExhaustFuktEff + cWA
-            backupexhausteff = True
+            rebuildExhaust = True
 
         End If
 
@@ -2501,24 +2498,24 @@ Failure:
                     sSupplyFuktEff = sSupplyFuktEff - 0.02
                     sExhaustFuktEff = sExhaustFuktEff - 0.02
                 End If
-                backupsupplyeff = True
-                backupexhausteff = True
+                rebuildSupply = True
+                rebuildExhaust = True
             End If
         End If
 
         If strType = "OM" And udtWell = Rotor.RotorWellHeight.wSL Then
             If sSupplyFaceHastighet >= 0.9 And sSupplyFaceHastighet <= 1.2 Then
                 sSupplyFuktEff = sSupplyFuktEff + 0.01
-                backupsupplyeff = True
+                rebuildSupply = True
                 sExhaustFuktEff = sExhaustFuktEff + 0.01
-                backupexhausteff = True
+                rebuildExhaust = True
             End If
             If sOAtemperatur > sEAtemperatur Then
                 If sSupplyFaceHastighet >= 1.9 And sSupplyFaceHastighet <= 3.1 Then
                     sSupplyFuktEff = sSupplyFuktEff - 0.01
-                    backupsupplyeff = True
+                    rebuildSupply = True
                     sExhaustFuktEff = sExhaustFuktEff - 0.01
-                    backupexhausteff = True
+                    rebuildExhaust = True
                 End If
             End If
         End If
@@ -2539,23 +2536,23 @@ Failure:
                 cWA = 0.06
             End If
             sSupplyFuktEff = sSupplyFuktEff + cSA
-            backupsupplyeff = True
+            rebuildSupply = True
             sExhaustFuktEff = sExhaustFuktEff + cWA
-            backupexhausteff = True
+            rebuildExhaust = True
         End If
 
         If strType = "OM" And udtWell = Rotor.RotorWellHeight.wH Then
             sSupplyFuktEff = sSupplyFuktEff - 0.03
-            backupsupplyeff = True
+            rebuildSupply = True
             sExhaustFuktEff = sExhaustFuktEff - 0.03
-            backupexhausteff = True
+            rebuildExhaust = True
         End If
 
         If strType = "OM" And udtWell = Rotor.RotorWellHeight.wH And sOAtemperatur > sEAtemperatur Then
             sSupplyFuktEff = sSupplyFuktEff - 0.03
-            backupsupplyeff = True
+            rebuildSupply = True
             sExhaustFuktEff = sExhaustFuktEff - 0.03
-            backupexhausteff = True
+            rebuildExhaust = True
         End If
 
         cEF = 0
@@ -2578,31 +2575,31 @@ Failure:
         ' Only applied when the humidity efficiency is already positive.
         If cEF <> 0 And sSupplyFuktEff > 0 Then
             sSupplyFuktEff = sSupplyFuktEff + cEF
-            backupsupplyeff = True
+            rebuildSupply = True
             sExhaustFuktEff = sExhaustFuktEff + cEF
-            backupexhausteff = True
+            rebuildExhaust = True
         End If
 
 
         If strType = "OM" Or strType = "OH" Or strType = "OE" Then
             ' Scales by (pressure/101325)^0.9, so 90000 Pa gives ×0.899. Even the default 101300
             ' differs slightly, so the rebuild flag is nearly always set for these types.
-            SolidSub = adjustDesiccantEfficiency(sSupplyFuktEff * 100, sLuftTryck) * 0.01
-            If SolidSub <> sSupplyFuktEff Then
-                sSupplyFuktEff = SolidSub
-                backupsupplyeff = True
+            AdjustedFuktEff = adjustDesiccantEfficiency(sSupplyFuktEff * 100, sLuftTryck) * 0.01
+            If AdjustedFuktEff <> sSupplyFuktEff Then
+                sSupplyFuktEff = AdjustedFuktEff
+                rebuildSupply = True
             End If
 
-            SolidSub = adjustDesiccantEfficiency(sExhaustFuktEff * 100, sLuftTryck) * 0.01
-            If SolidSub <> sExhaustFuktEff Then
-                sExhaustFuktEff = SolidSub
-                backupexhausteff = True
+            AdjustedFuktEff = adjustDesiccantEfficiency(sExhaustFuktEff * 100, sLuftTryck) * 0.01
+            If AdjustedFuktEff <> sExhaustFuktEff Then
+                sExhaustFuktEff = AdjustedFuktEff
+                rebuildExhaust = True
             End If
         End If
 
         ' Rebuilds the supply state from the adjusted efficiency and caps it at 99 % RH. The
         ' efficiency is then derived again, so it reflects that cap.
-        If backupsupplyeff Then
+        If rebuildSupply Then
             If sSupplyFuktEff < 0 Then sSupplyFuktEff = 0
             If sSupplyFuktEff > 99 Then sSupplyFuktEff = 99
 
@@ -2622,7 +2619,7 @@ Failure:
 
         End If
         'Exhaust Humidity effictiveness adjust
-        If backupexhausteff Then
+        If rebuildExhaust Then
             If sExhaustFuktEff < 0 Then sExhaustFuktEff = 0
             If sExhaustFuktEff > 99 Then sExhaustFuktEff = 99
 
@@ -2661,10 +2658,10 @@ Failure:
 
 
         'Calculate amount of leakage air with rotor
-        Exstro = SafeDivide(sSupplyTryckfall, FS)
-        ' Pressure drop per unit channel velocity. It is recomputed at 2597 after the
+        SupplyDropPerVelocity = SafeDivide(sSupplyTryckfall, FS)
+        ' Pressure drop per unit channel velocity. It is recomputed further down after the
         ' pressure-drop corrections.
-        baktro = SafeDivide(sExhaustTryckfall, FEA)
+        ExhaustDropPerVelocity = SafeDivide(sExhaustTryckfall, FEA)
         ' Pressure difference plus the mean of both drops. Example: 100 with drops of 150 and 130
         ' gives (200 + 280)/2 = 240.
         sMeanLeakagePressureDrop = (2 * iDifferencePressure + Math.Abs(sSupplyTryckfall) + Math.Abs(sExhaustTryckfall)) / 2
@@ -2676,14 +2673,14 @@ Failure:
 
             Select Case udtFixedLeakage
                 Case Rotor.eFixedLeakage.fl3
-                    L_1 = 3
+                    LeakagePercent = 3
                 Case Rotor.eFixedLeakage.fl5
-                    L_1 = 5
+                    LeakagePercent = 5
                 Case Else
-                    L_1 = 0
+                    LeakagePercent = 0
             End Select
 
-            sLeakageFlow = (L_1 / 100) * sOAVolym
+            sLeakageFlow = (LeakagePercent / 100) * sOAVolym
         ElseIf udtLeakageCalc = Rotor.eLeakageCalc.lcUserDef Then
             If iDifferencePressure >= 0 Then
                 'Purge flow
@@ -2708,10 +2705,10 @@ Failure:
 
                 'Area of the purge sector
                 P_ud = modAP.Square(Radius) * Pi() / 360 * u_0
-                ' Y21 is the positive root of 0.6·h_ud·k²·y² + Exstro·y = DifferencePressure +
+                ' Y21 is the positive root of 0.6·h_ud·k²·y² + SupplyDropPerVelocity·y = DifferencePressure +
                 ' 0.2·supply drop, where k = P_ud/A_ud. With paNone, P_ud is 0 and SafeDivide
                 ' turns every term to 0, so Y21 and the purge flow are 0.
-                Y21 = -SafeDivide(Exstro, 1.2 * h_ud * modAP.Square(SafeDivide(P_ud, A_ud))) + Math.Sqrt(modAP.Square(SafeDivide(Exstro, 1.2 * h_ud * modAP.Square(SafeDivide(P_ud, A_ud)))) + _
+                Y21 = -SafeDivide(SupplyDropPerVelocity, 1.2 * h_ud * modAP.Square(SafeDivide(P_ud, A_ud))) + Math.Sqrt(modAP.Square(SafeDivide(SupplyDropPerVelocity, 1.2 * h_ud * modAP.Square(SafeDivide(P_ud, A_ud)))) + _
                     SafeDivide(iDifferencePressure + 0.2 * sSupplyTryckfall, 0.6 * h_ud * modAP.Square(SafeDivide(P_ud, A_ud))))
 
                 sPurgeFlow = Y21 * P_ud
@@ -2796,13 +2793,13 @@ Failure:
         ' ratio is 1 and the actual drop equals the nominal one.
         sEADensitetVerklig = fDensitet(sLuftTryck, sEAtemperatur, sEAAbsFukt)
 
-        Exstro = SafeDivide(sSupplyTryckfall, FS)
-        baktro = SafeDivide(sExhaustTryckfall, FEA)
+        SupplyDropPerVelocity = SafeDivide(sSupplyTryckfall, FS)
+        ExhaustDropPerVelocity = SafeDivide(sExhaustTryckfall, FEA)
 
         sSupplyHastighetVerklig = SafeDivide(SafeDivide(sOAVolym * sOADensitet, sOADensitetVerklig), FreeArea)
         sExhaustHastighetVerklig = SafeDivide(SafeDivide(sEAVolym * sEADensitet, sEADensitetVerklig), FreeArea)
-        sSupplyTryckfallVerklig = Exstro * sSupplyHastighetVerklig
-        sExhaustTryckfallVerklig = baktro * sExhaustHastighetVerklig
+        sSupplyTryckfallVerklig = SupplyDropPerVelocity * sSupplyHastighetVerklig
+        sExhaustTryckfallVerklig = ExhaustDropPerVelocity * sExhaustHastighetVerklig
 
         If sOAtemperatur > sEAtemperatur And udtLeakageCalc = Rotor.eLeakageCalc.lcUserDef Then
             If iDifferencePressure = 0 Then
@@ -2938,20 +2935,20 @@ Failure:
         If bolCalcEnergy = False Then
             ' The inner rotor has CalcEnergy set, so its own calculate skips this block and cannot
             ' recurse.
-            Dim Egenrotorhet As New Rotor
+            Dim ReferenceRotor As New Rotor
             'Default calculation
-            Egenrotorhet.CalcEnergy = True 'Make sure that we are not trying to calculate forever
-            Egenrotorhet.setRotorDataLeakFull(strType, dRPM, Me.Diameter, dRotorWellHöjd, dRotorDjup, udtStyle, udtFoil, bHoriz, udtLeakageCalc, udtFixedLeakage, udtPurgeAngle, iDifferencePressure, sCasingType)
+            ReferenceRotor.CalcEnergy = True 'Make sure that we are not trying to calculate forever
+            ReferenceRotor.setRotorDataLeakFull(strType, dRPM, Me.Diameter, dRotorWellHöjd, dRotorDjup, udtStyle, udtFoil, bHoriz, udtLeakageCalc, udtFixedLeakage, udtPurgeAngle, iDifferencePressure, sCasingType)
             ' Reference case: equal flows of the outdoor volume, 5 °C and 25 °C, 0 % RH.
-            Egenrotorhet.setFlowData(sOAVolym, 5, 0, sOAVolym, 25, 0, sLuftTryck, sLuftDensitet)
-            ByteEff = Egenrotorhet.EfficiencyTemperatureSupply * 100
-            eff_Out = Egenrotorhet.PressuredropSupply
-            sErpEff = modAP.Ceil(ByteEff)
+            ReferenceRotor.setFlowData(sOAVolym, 5, 0, sOAVolym, 25, 0, sLuftTryck, sLuftDensitet)
+            ReferenceEff = ReferenceRotor.EfficiencyTemperatureSupply * 100
+            ReferencePressureDrop = ReferenceRotor.PressuredropSupply
+            sErpEff = modAP.Ceil(ReferenceEff)
             If strType = "OT" Or strType = "OK" Or strType = "OC" Then
                 ' Example: efficiency 78 % and drop 120 give ceil(78 - 1.95) = 77, which is H1.
-                sEnergyEff = modAP.Ceil(ByteEff - 0.01626 * eff_Out)
+                sEnergyEff = modAP.Ceil(ReferenceEff - 0.01626 * ReferencePressureDrop)
             Else
-                sEnergyEff = modAP.Ceil(ByteEff - 2)
+                sEnergyEff = modAP.Ceil(ReferenceEff - 2)
             End If
             If sEnergyEff >= 75 Then
                 sEnergyEffClass = "H1"
@@ -2994,7 +2991,6 @@ Failure:
         Exit Function
 ' Returns the error number. Results computed before the error keep their new values.
 Failure:
-        ErrorNumber = Err.Number
         calculate = Err.Number
         Exit Function
 
