@@ -173,29 +173,29 @@ Public Class Casing
     ''' </summary>
     Function getWeight(Optional ByVal Casing As Casing = Nothing) As Double
         If Casing Is Nothing Then Casing = Me
-        Dim h100, H150, W100, W150 As Double
+        Dim Linear0, Quadratic0, Quadratic50, Linear50 As Double
         Select Case Casing.CasingType
             Case CasingTypes.casingOCS
-                W100 = 0.0000114297
-                H150 = 0.0000097836
-                W150 = 0.0543412731
-                H100 = 0.0400265961
+                Quadratic50 = 0.0000114297
+                Quadratic0 = 0.0000097836
+                Linear50 = 0.0543412731
+                Linear0 = 0.0400265961
             Case CasingTypes.casingOCL
-                W100 = 0.0000115451
-                H150 = 0.0000097511
-                W150 = 0.0558952943
-                H100 = 0.0420537062
+                Quadratic50 = 0.0000115451
+                Quadratic0 = 0.0000097511
+                Linear50 = 0.0558952943
+                Linear0 = 0.0420537062
             Case CasingTypes.casingCS, CasingTypes.casingCSD
-                H150 = 0.0000160872
-                H100 = 0.0084633684
+                Quadratic0 = 0.0000160872
+                Linear0 = 0.0084633684
             Case CasingTypes.casingD
-                W100 = 0.0000044293
-                H150 = 0.0000044293
-                W150 = 0.0946614258
-                H100 = 0.0816704258
+                Quadratic50 = 0.0000044293
+                Quadratic0 = 0.0000044293
+                Linear50 = 0.0946614258
+                Linear0 = 0.0816704258
             Case CasingTypes.casingDS
-                H150 = 0.0000044293
-                H100 = 0.0706294258
+                Quadratic0 = 0.0000044293
+                Linear0 = 0.0706294258
             Case CasingTypes.casingNone
                 getWeight = 0
                 Exit Function
@@ -205,12 +205,12 @@ Public Class Casing
         Dim H As Double = (Casing.Height + Casing.Length) / 2
 
 
-        ' Uninsulated casings use H150*H² + H100*H. For example, an OCS with H = 1000 gives
+        ' Uninsulated casings use Quadratic0*H² + Linear0*H. For example, an OCS with H = 1000 gives
         ' 9.78 + 40.03 = 49.81.
         If Casing.Insulated = Insulation.i0 Then
-            W = (H150) * H ^ 2 + (H100) * H
+            W = (Quadratic0) * H ^ 2 + (Linear0) * H
         ElseIf Casing.Insulated = Insulation.i50 Then
-            W = (W100) * H ^ 2 + (W150) * H
+            W = (Quadratic50) * H ^ 2 + (Linear50) * H
         End If
         ' The result is clamped to zero before the type factors are applied.
         If W < 0 Then W = 0

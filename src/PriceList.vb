@@ -347,7 +347,7 @@ NoObject:
         'If the size given does not exist in the price list, attempt to interpolate a price from the two nearest fit
 
         Dim blnIsHorisontal As Boolean
-        Dim curBasePrice As Double
+        Dim curHorisExtra As Double
         Dim intCounter As Integer
         Dim intSide As Integer
         Dim objCasing As New PriceCasing
@@ -365,7 +365,7 @@ NoObject:
         Dim strMaterial As String
 
         ' Do some magic to find the correct casing
-        curBasePrice = 0
+        curHorisExtra = 0
         If UBound(arrTmpTokens) >= 3 Then
 
             ' Split the materialcode to find the basematerial and parts in the casing code
@@ -382,8 +382,8 @@ NoObject:
 
                 ' This price is added to whatever casing price is found. Without it there is no
                 ' price.
-                curBasePrice = getAccessoryPrice("Horis-Ca", Diameter)
-                If curBasePrice = -1 Then Return -1
+                curHorisExtra = getAccessoryPrice("Horis-Ca", Diameter)
+                If curHorisExtra = -1 Then Return -1
 
             End If '##EndOfsSecIf
 
@@ -405,7 +405,7 @@ NoObject:
                 If objCasing.pint_Side = intSide Then
 
                     On Error GoTo 0
-                    Return objCasing.pdbl_Price + curBasePrice
+                    Return objCasing.pdbl_Price + curHorisExtra
 
                 End If '##EndOfsSecIf
 
@@ -435,7 +435,7 @@ StopLooking:
 
             Else
 
-                getCasingPrice = objLastCasing.pdbl_Price + (((objCasing.pdbl_Price - objLastCasing.pdbl_Price) / (objCasing.pint_Side - objLastCasing.pint_Side)) * (intSide - objLastCasing.pint_Side)) + curBasePrice
+                getCasingPrice = objLastCasing.pdbl_Price + (((objCasing.pdbl_Price - objLastCasing.pdbl_Price) / (objCasing.pint_Side - objLastCasing.pint_Side)) * (intSide - objLastCasing.pint_Side)) + curHorisExtra
 
             End If '##EndOfsSecIf
 
@@ -789,7 +789,7 @@ NoObject:
         Dim strMatEXT As String
         Dim strMatKOP As String
         Dim dblMatROT As Double
-        Dim dblMatEXT As Double
+        Dim dblMatCOM As Double
         Dim dblMatKOP As Double
         Dim strTokens() As String = Nothing
 
@@ -823,9 +823,9 @@ NoObject:
         ' "WH-" plus the complement is used as the factor.
         If UCase(strComplementMaterial) <> "N" Then
             strMaterial = "WH-" & UCase(strComplementMaterial)
-            dblMatEXT = getRotorPricePrivate(strMaterial, Diameter)
+            dblMatCOM = getRotorPricePrivate(strMaterial, Diameter)
         Else
-            dblMatEXT = 1
+            dblMatCOM = 1
         End If '##EndOfsSecIf
 
         strMaterial = UCase(strBaseMaterial & "-" & strMatROT & "-" & strMatCON)
@@ -843,12 +843,12 @@ NoObject:
         End If '##EndOfsSecIf
 
         ' If either rotor lookup or the horizontal extra fails, the whole price is -1.
-        If dblMatEXT = -1 Or dblMatROT = -1 Or dblMatKOP = -1 Then
+        If dblMatCOM = -1 Or dblMatROT = -1 Or dblMatKOP = -1 Then
             getRotorPrice = -1
 
         Else
 
-            getRotorPrice = (dblMatEXT * dblMatROT) + dblMatKOP
+            getRotorPrice = (dblMatCOM * dblMatROT) + dblMatKOP
 
         End If '##EndOfsSecIf
 

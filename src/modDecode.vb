@@ -123,20 +123,20 @@ ERR_HANDLER:
 
     Public Function Decode(ByVal TextToDecode As String) As String
         Dim i As Integer, iRowValue As Integer, rowValue As Integer, checkValue As Integer
-        Dim lTemp, lTemp2 As Integer
+        Dim lSeed, lChecksum As Integer
 
         If Len(TextToDecode) <= 6 Then Return ""
 
         On Error GoTo ERR_HANDLER
 
-        lTemp = StringToLong(Left(TextToDecode, 4))
-        lTemp2 = StringToInteger(Right(TextToDecode, 2))
+        lSeed = StringToLong(Left(TextToDecode, 4))
+        lChecksum = StringToInteger(Right(TextToDecode, 2))
 
         TextToDecode = Mid(TextToDecode, 5, Len(TextToDecode) - 6)
 
         Rnd(-1)
 
-        Randomize(lTemp)
+        Randomize(lSeed)
         For i = 1 To Len(TextToDecode)
             checkValue = (checkValue + Asc(Mid(TextToDecode, i, 1))) Mod 32767
             iRowValue = Rnd() * 256
@@ -144,7 +144,7 @@ ERR_HANDLER:
             While rowValue < 0 : rowValue = rowValue + 256 : End While
             Mid(TextToDecode, i, 1) = Chr(rowValue)
         Next i
-        If checkValue <> lTemp2 Then TextToDecode = ""
+        If checkValue <> lChecksum Then TextToDecode = ""
 
         Decode = TextToDecode
         Exit Function
@@ -155,17 +155,17 @@ ERR_HANDLER:
 
     Public Function Decode2(ByVal TextToDecode As String) As String
         Dim i As Integer, j As Integer, tempValue As Integer, value As Integer, checkValue As Integer
-        Dim lTemp, lTemp2 As Integer
+        Dim lSeed, lChecksum As Integer
 
         If Len(TextToDecode) <= 9 Then Return "-1"
 
         On Error GoTo ERR_HANDLER
 
-        lTemp = StringToLong2(Left(TextToDecode, 6))
+        lSeed = StringToLong2(Left(TextToDecode, 6))
 
-        lTemp2 = StringToInteger2(Right(TextToDecode, 3))
+        lChecksum = StringToInteger2(Right(TextToDecode, 3))
 
-        If lTemp = -1 Or lTemp2 = -1 Then Return "-1"
+        If lSeed = -1 Or lChecksum = -1 Then Return "-1"
 
         TextToDecode = Mid(TextToDecode, 7, Len(TextToDecode) - 9)
 
@@ -173,7 +173,7 @@ ERR_HANDLER:
 
         Rnd(-1)
 
-        Randomize(lTemp)
+        Randomize(lSeed)
         For i = 1 To Len(TextToDecode)
             Select Case (i - 1) Mod 4
                 Case 0

@@ -156,28 +156,28 @@ Module modPsychrometrics
         'Lufttryck is given in Pa
         'Entalpi is given in kJ/kg
         'RelFukt is given in %
-        Dim nuAbsFukt, nuRelFukt, Temperatur1, Temperatur2 As Double
+        Dim nuAbsFukt, nuRelFukt, Temperatur1, nuEntalpi As Double
 
         nuRelFukt = RelFukt / 100
 
         'Initialiserings anrop
         Temperatur1 = Entalpi + 1
         ' Starting above Entalpi forces at least one pass of the first loop.
-        Temperatur2 = Entalpi + 2
+        nuEntalpi = Entalpi + 2
         If Temperatur1 > 100 Then Temperatur1 = 100
 
         'Iterering
-        Do While Temperatur2 > Entalpi
+        Do While nuEntalpi > Entalpi
             Temperatur1 = Temperatur1 - 1
             nuAbsFukt = fAbsFukt(Lufttryck, Temperatur1, nuRelFukt * 100) / 1000
-            Temperatur2 = 1.01 * Temperatur1 + nuAbsFukt * (1.86 * Temperatur1 + 2501)
+            nuEntalpi = 1.01 * Temperatur1 + nuAbsFukt * (1.86 * Temperatur1 + 2501)
         Loop
-        While Temperatur2 < Entalpi
+        While nuEntalpi < Entalpi
             Temperatur1 += 0.01
             'Absolutfuktighet
             nuAbsFukt = fAbsFukt(Lufttryck, Temperatur1, nuRelFukt * 100) / 1000
             'Entalpi vid aktuell Temperatur
-            Temperatur2 = 1.01 * Temperatur1 + nuAbsFukt * (1.86 * Temperatur1 + 2501)
+            nuEntalpi = 1.01 * Temperatur1 + nuAbsFukt * (1.86 * Temperatur1 + 2501)
         End While
         fTemperaturIterering = Temperatur1 - 0.005
     End Function
