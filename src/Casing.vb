@@ -353,12 +353,12 @@ Public Class Casing
     ''' </summary>
     Friend Function largestPossibleRotor(ByVal SmallestSide As Integer, ByVal CasingType As String, ByVal Depth As Rotor.RotorDepth, ByRef Diameter As Integer) As Boolean
         Diameter = SmallestSide
-        Dim a, b, c As Integer
+        Dim H, W, L As Integer
         Do While Diameter >= 400
-            smallestPossibleCasing(Diameter, CasingType, Depth, a, b, c)
+            smallestPossibleCasing(Diameter, CasingType, Depth, H, W, L)
             ' For CS with SmallestSide 1000: 990 needs 1090, and so on down to 900, which
             ' needs 1000 and is accepted.
-            If a > 0 And a <= SmallestSide And b <= SmallestSide Then Return True
+            If H > 0 And H <= SmallestSide And W <= SmallestSide Then Return True
             Diameter += -10
         Loop
         ' On failure, Diameter holds the last value reached, which is below 400.

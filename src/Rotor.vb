@@ -160,7 +160,7 @@ Public Class Rotor
         Dim rotorDiameter As Integer
         Dim intDia As Integer
         Dim stepSize As Integer
-        Dim aString As String
+        Dim largestTried As String
         Dim i As Short
         Dim standardtempOnly As Boolean
         ' Four slots per pass. Pass Low uses 0-3 and std uses 4-7. pass starts at std and only
@@ -190,7 +190,7 @@ Public Class Rotor
             SuggestRotor = False
             Exit Function
         End If
-        aString = ""
+        largestTried = ""
         intDia = rotorDiameter
 
         Do While rotorDiameter >= 400
@@ -205,7 +205,7 @@ Public Class Rotor
 
             ' Keeps the first, largest name tried. It is the answer when no size qualified. The
             ' style letter depends only on diameter (≤ 2450 → W).
-            If aString = "" Then aString = RotorType & "-" & CStr(Choose(pass + 1, "L", "N", "H")) & If(rotorDiameter <= 2450, "-W-", "-S-") & rotorDiameter
+            If largestTried = "" Then largestTried = RotorType & "-" & CStr(Choose(pass + 1, "L", "N", "H")) & If(rotorDiameter <= 2450, "-W-", "-S-") & rotorDiameter
 
             ' Count is incremented before this test, so the first two sizes below MinEfficiency
             ' are still stored if their pressure drop fits.
@@ -265,7 +265,7 @@ Public Class Rotor
         Next i
 
         ' No stored rotor at all: fall back to the largest size tried.
-        If SuggestedRotors = "" Then SuggestedRotors = aString
+        If SuggestedRotors = "" Then SuggestedRotors = largestTried
 
         SuggestRotor = True
         On Error GoTo 0
