@@ -348,17 +348,13 @@ Public Class Driveunit
         If Me.udtDrivetype = Drives.driveNone Then
             Return 0
         Else
-            Dim strMotor As String
-
-            strMotor = Me.getDriveunit.PriceName
-
             If pCurrentList.FileName <> FileName Then
                 ' open new file if not the same as before!
                 If Not pCurrentList.openFile(FileName, True) Then
                     Return -1
                 End If
             End If
-            Return pCurrentList.getMotorPrice(strMotor)
+            Return pCurrentList.getMotorPrice(Me.getDriveunit.PriceName)
         End If
     End Function
 

@@ -3,13 +3,10 @@ Module modDecode
     Private Const pad As String = "="
 
     Public Function StringToLong(ByVal s As String) As Integer
-        Dim l As Integer
-        l = (256 ^ 3 * Asc(Mid(s, 4, 1)) + _
+        StringToLong = (256 ^ 3 * Asc(Mid(s, 4, 1)) + _
             256 ^ 2 * Asc(Mid(s, 3, 1)) + _
             256 ^ 1 * Asc(Mid(s, 2, 1)) + _
             256 ^ 0 * Asc(Mid(s, 1, 1)))
-
-        StringToLong = l
     End Function
 
     Public Function StringToLong2(ByVal s As String) As Integer
@@ -52,11 +49,8 @@ Done:
     End Function
 
     Public Function StringToInteger(ByVal s As String) As Short
-        Dim l As Integer
-        l = (256 ^ 1 * Asc(Mid(s, 2, 1)) + _
+        StringToInteger = (256 ^ 1 * Asc(Mid(s, 2, 1)) + _
             256 ^ 0 * Asc(Mid(s, 1, 1)))
-
-        StringToInteger = l
     End Function
 
     Public Function StringToInteger2(ByVal s As String) As Short
@@ -86,9 +80,7 @@ Done:
     End Function
 
     Public Function StringToFloat2(ByVal s As String) As Double
-        Dim l As Double
-        l = StringToLong2(s) / 1000
-        StringToFloat2 = l
+        StringToFloat2 = StringToLong2(s) / 1000
     End Function
 
     Public Function DecodeFromFile(ByVal Filnamn As String) As String
